@@ -1,0 +1,197 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Text
+Imports System.Security.Cryptography
+Imports System.Threading
+
+Public Class OTAUpdateClient
+    ''' <summary>
+    ''' Holds 101 bytes.
+    ''' </summary>
+    Private rbuff(100) As Byte
+    Private _dataSocket As Socket
+    Private _commandSocket As Socket
+
+    Public Function GetEspIPAddress(ByRef ip As String) As Boolean
+        ' Get the first local address in the 192.168.4.x network
+        For Each item In Dns.GetHostAddresses(Dns.GetHostName)
+            If item.ToString.StartsWith("192.168.4.") Then
+                ip = item.ToString()
+                Return True
+            End If
+        Next
+
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Two digits per byte, e.g. {&amp;H0A, &amp;HFF} gives "0aff".
+    ''' </summary>
+    Public Function ToHex(bytes() As Byte, upperCase As Boolean) As String
+        Dim result As StringBuilder = New StringBuilder(bytes.Length * 2)
+
+        For i As Integer = 0 To bytes.Length - 1
+            result.Append(bytes(i).ToString(If(upperCase, "X2", "x2")))
+        Next
+
+        Return result.ToString()
+    End Function
+
+    Public Function MD5Hash(ByVal [data] As Byte()) As String
+        Using engine As MD5 = MD5.Create()
+            Dim hash_byte As Byte() = engine.ComputeHash([data])
+
+            Return ToHex(hash_byte, False)
+        End Using
+    End Function
+
+    Public Enum OTACommand
+        FLASH = 0
+        SPIFFS = 100
+        AUTH = 200
+    End Enum
+
+    Public Class LogChangedEventArgs
+        Inherits System.EventArgs
+        Public Property Percentage() As Integer
+        Public Property Text As String
+        ''' <summary>
+        ''' Rank is 0 while in progress, 1 on success and 2 on failure, as UploadFirmware raises it.
+        ''' </summary>
+        Public Property Rank As Integer
+        Public Sub New(ByVal t As String, ByVal p As Integer, ByVal r As Integer)
+            Percentage = p
+            Text = t
+            Rank = r
+        End Sub
+    End Class
+
+    ''' <summary>
+    ''' Also raised from the progress thread, so Windows Forms handlers must marshal to the UI
+    ''' thread before touching controls.
+    ''' </summary>
+    Public Event LogChanged(ByVal sender As Object, ByVal e As LogChangedEventArgs)
+
+    Public Sub UploadFirmware(ByVal localAddress As String, ByVal remoteAddress As String, ByVal remotePort As Integer, ByVal Filename As String, ByVal Command As OTACommand, Optional ByVal localPort As Integer = 0)
+        Dim t As Thread = New Thread(New ThreadStart(AddressOf Virtualpercent))
+        Try
+            _dataSocket = New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
+            _commandSocket = New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
+
+            Dim Local_IpAdress As IPAddress = IPAddress.Parse(localAddress)
+
+            RaiseEvent LogChanged(Me, New LogChangedEventArgs("starting response socket...", 5, 0))
+
+            Dim LocalEndPoint As IPEndPoint = New IPEndPoint(Local_IpAdress, localPort)
+
+            ' The listener must exist before the invite goes out, because the device connects back
+            ' once it accepts.
+            _dataSocket.Bind(LocalEndPoint)
+            _dataSocket.Listen(1)
+
+            ' With localPort 0 the system picks a free port, so the real port is read back here
+            ' for the invite.
+            Dim ep As IPEndPoint = TryCast(_dataSocket.LocalEndPoint, IPEndPoint)
+
+            RaiseEvent LogChanged(Me, New LogChangedEventArgs(String.Format("bound to {0}", ep), 10, 0))
+
+            Dim FileBytes() As Byte = My.Computer.FileSystem.ReadAllBytes(Filename)
+            ' Invite format is "<command> <port> <size> <md5>\n", e.g. "0 50123 409600 " plus 32
+            ' hex characters for a 409600-byte flash image.
+            Dim inviteMessage As String = $"{CInt(Command)} {ep.Port} {FileBytes.Length} {MD5Hash(FileBytes)}" & vbLf
+
+            RaiseEvent LogChanged(Me, New LogChangedEventArgs("invite message: " + inviteMessage.Trim, 15, 0))
+
+
+            Dim remote_ipAdress = Dns.GetHostAddresses(remoteAddress).FirstOrDefault
+
+            Dim RemoteEndPoint As IPEndPoint = New IPEndPoint(remote_ipAdress, remotePort)
+
+            RaiseEvent LogChanged(Me, New LogChangedEventArgs(String.Format("remote ip: {0}", remote_ipAdress), 15, 0))
+
+            RaiseEvent LogChanged(Me, New LogChangedEventArgs("sending invitation...", 20, 0))
+
+            _commandSocket.ReceiveTimeout = 5000
+            _commandSocket.SendTimeout = 5000
+
+            _commandSocket.SendTo(Encoding.ASCII.GetBytes(inviteMessage), RemoteEndPoint)
+
+            ' Blocks for up to 5000 ms; a timeout throws and is reported through the Catch block.
+            _commandSocket.Receive(rbuff)
+
+            Dim text As String = Encoding.ASCII.GetString(rbuff).Trim()
+
+            Dim AnswerText As String = ""
+
+            'remove invisible character
+            For Each c As Char In text
+                If Char.IsLetterOrDigit(c) Then
+
+                    AnswerText &= c
+
+                End If
+            Next
+
+
+            RaiseEvent LogChanged(Me, New LogChangedEventArgs("invite answer: " + AnswerText, 25, 0))
+
+            ' Tests the raw reply, not the filtered AnswerText, which only feeds the log.
+            If Not text.Contains("OK") Then
+                'authentication failed.. invite not accepted
+                RaiseEvent LogChanged(Me, New LogChangedEventArgs("authentication failed!", 100, 2))
+                Return
+            End If
+
+            RaiseEvent LogChanged(Me, New LogChangedEventArgs("authentication correct!", 30, 0))
+
+            _commandSocket.Close()
+
+            RaiseEvent LogChanged(Me, New LogChangedEventArgs("waiting for device...", 35, 0))
+
+            ' Accept has no timeout and waits until the device connects.
+            Dim socket As Socket = _dataSocket.Accept()
+
+            RaiseEvent LogChanged(Me, New LogChangedEventArgs("Connected : " + socket.RemoteEndPoint.ToString(), 40, 0))
+
+            socket.SendTimeout = 120000
+            socket.ReceiveTimeout = 60000
+
+
+            RaiseEvent LogChanged(Me, New LogChangedEventArgs("Sending file...", 50, 0))
+
+            ' SendFile reports no progress, so this thread steps 50 to 80 once per second, about
+            ' 31 s.
+            t.Start()
+
+            socket.SendFile(Filename)
+
+            t.Abort()
+
+            RaiseEvent LogChanged(Me, New LogChangedEventArgs("Waiting for transfer completed...", 99, 0))
+
+            ' Any reply, or the device closing the connection, is taken as success.
+            socket.Receive(rbuff)
+
+            RaiseEvent LogChanged(Me, New LogChangedEventArgs("Success!!", 100, 1))
+
+            socket.Close()
+
+            _dataSocket.Close()
+        Catch ex As Exception
+            RaiseEvent LogChanged(Me, New LogChangedEventArgs("Error: " + ex.Message, 100, 2))
+            If t IsNot Nothing Then
+                t.Abort()
+            End If
+        End Try
+        _dataSocket.Dispose()
+        _commandSocket.Dispose()
+    End Sub
+
+    Private Sub Virtualpercent()
+        For i = 50 To 80
+            RaiseEvent LogChanged(Me, New LogChangedEventArgs("....", i, 0))
+
+            Thread.Sleep(1000)
+        Next
+    End Sub
+End Class
