@@ -51,6 +51,12 @@ Public Class OTAUpdateClient
         AUTH = 200
     End Enum
 
+    Public Enum Rank
+        Debug = 0
+        Sucess = 1
+        Exception_Or_Fail = 2
+    End Enum
+
     Public Class LogChangedEventArgs
         Inherits System.EventArgs
         Public Property Percentage() As Integer
