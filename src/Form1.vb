@@ -96,7 +96,7 @@ Public Class Form1
     Public Function fw_version() As String
         Try
             Dim client As New WebClient
-            Dim infos = client.DownloadString("http://192.168.4.1/sys")
+            Dim infos = client.DownloadString("http://" & OTAUpdateClient.BoardAddress & "/sys")
             Dim thisobj = New JavaScriptSerializer().DeserializeObject(infos)
             Dim dic As Dictionary(Of String, Object) = thisobj
             ' Any failure, including a missing "fw" key or a reply that is not a JSON object, ends
@@ -116,7 +116,7 @@ Public Class Form1
 
             Dim client As New WebClient
             ' script.js is read as gzip data and decompressed before searching.
-            Dim ms As New MemoryStream(client.DownloadData("http://192.168.4.1/script.js"))
+            Dim ms As New MemoryStream(client.DownloadData("http://" & OTAUpdateClient.BoardAddress & "/script.js"))
             Using compressStream As New GZipStream(ms, CompressionMode.Decompress)
                 Using stream As New StreamReader(compressStream)
                     jsver = stream.ReadToEnd
@@ -142,7 +142,7 @@ Public Class Form1
         binStream.CopyTo(file)
         binStream.Close()
         file.Close()
-        Ota.UploadFirmware(myip, "192.168.4.1", "8266", tmpPath, OTAUpdateClient.OTACommand.FLASH, 0)
+        Ota.UploadFirmware(myip, OTAUpdateClient.BoardAddress, "8266", tmpPath, OTAUpdateClient.OTACommand.FLASH, 0)
         My.Computer.FileSystem.DeleteFile(tmpPath)
         ' Keeps updstar set ten more seconds after the upload returns, so the timer does not
         ' re-enable the buttons meanwhile.
@@ -159,7 +159,7 @@ Public Class Form1
         binStream.CopyTo(file)
         binStream.Close()
         file.Close()
-        Ota.UploadFirmware(myip, "192.168.4.1", "8266", tmpPath, OTAUpdateClient.OTACommand.SPIFFS, 0)
+        Ota.UploadFirmware(myip, OTAUpdateClient.BoardAddress, "8266", tmpPath, OTAUpdateClient.OTACommand.SPIFFS, 0)
         My.Computer.FileSystem.DeleteFile(tmpPath)
         Thread.Sleep(10000)
 

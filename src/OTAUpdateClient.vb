@@ -11,11 +11,15 @@ Public Class OTAUpdateClient
     Private rbuff(100) As Byte
     Private _dataSocket As Socket
     Private _commandSocket As Socket
+    ''' <summary>
+    ''' The board's address: the SMSB121TH_BOARD environment variable, else 192.168.4.1.
+    ''' </summary>
+    Public Shared ReadOnly BoardAddress As String = If(Environment.GetEnvironmentVariable("SMSB121TH_BOARD"), "192.168.4.1")
 
     Public Function GetEspIPAddress(ByRef ip As String) As Boolean
-        ' Get the first local address in the 192.168.4.x network
+        ' Get the first local address in the board's network (192.168.4.x by default)
         For Each item In Dns.GetHostAddresses(Dns.GetHostName)
-            If item.ToString.StartsWith("192.168.4.") Then
+            If item.ToString.StartsWith(BoardAddress.Substring(0, BoardAddress.LastIndexOf(".") + 1)) Then
                 ip = item.ToString()
                 Return True
             End If
