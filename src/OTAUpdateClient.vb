@@ -77,8 +77,8 @@ Public Class OTAUpdateClient
     End Class
 
     ''' <summary>
-    ''' Also raised from the progress thread, so Windows Forms handlers must marshal to the UI
-    ''' thread before touching controls.
+    ''' Also raised from the progress thread; Invoke.Raise hands each handler on a control to that
+    ''' control's thread.
     ''' </summary>
     Public Event LogChanged(ByVal sender As Object, ByVal e As LogChangedEventArgs)
 
@@ -90,7 +90,7 @@ Public Class OTAUpdateClient
 
             Dim Local_IpAdress As IPAddress = IPAddress.Parse(localAddress)
 
-            RaiseEvent LogChanged(Me, New LogChangedEventArgs("starting response socket...", 5, 0))
+            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("starting response socket...", 5, 0)})
 
             Dim LocalEndPoint As IPEndPoint = New IPEndPoint(Local_IpAdress, localPort)
 
@@ -103,23 +103,23 @@ Public Class OTAUpdateClient
             ' for the invite.
             Dim ep As IPEndPoint = TryCast(_dataSocket.LocalEndPoint, IPEndPoint)
 
-            RaiseEvent LogChanged(Me, New LogChangedEventArgs(String.Format("bound to {0}", ep), 10, 0))
+            Raise(LogChangedEvent, {Me, New LogChangedEventArgs(String.Format("bound to {0}", ep), 10, 0)})
 
             Dim FileBytes() As Byte = My.Computer.FileSystem.ReadAllBytes(Filename)
             ' Invite format is "<command> <port> <size> <md5>\n", e.g. "0 50123 409600 " plus 32
             ' hex characters for a 409600-byte flash image.
             Dim inviteMessage As String = $"{CInt(Command)} {ep.Port} {FileBytes.Length} {MD5Hash(FileBytes)}" & vbLf
 
-            RaiseEvent LogChanged(Me, New LogChangedEventArgs("invite message: " + inviteMessage.Trim, 15, 0))
+            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("invite message: " + inviteMessage.Trim, 15, 0)})
 
 
             Dim remote_ipAdress = Dns.GetHostAddresses(remoteAddress).FirstOrDefault
 
             Dim RemoteEndPoint As IPEndPoint = New IPEndPoint(remote_ipAdress, remotePort)
 
-            RaiseEvent LogChanged(Me, New LogChangedEventArgs(String.Format("remote ip: {0}", remote_ipAdress), 15, 0))
+            Raise(LogChangedEvent, {Me, New LogChangedEventArgs(String.Format("remote ip: {0}", remote_ipAdress), 15, 0)})
 
-            RaiseEvent LogChanged(Me, New LogChangedEventArgs("sending invitation...", 20, 0))
+            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("sending invitation...", 20, 0)})
 
             _commandSocket.ReceiveTimeout = 5000
             _commandSocket.SendTimeout = 5000
@@ -143,31 +143,31 @@ Public Class OTAUpdateClient
             Next
 
 
-            RaiseEvent LogChanged(Me, New LogChangedEventArgs("invite answer: " + AnswerText, 25, 0))
+            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("invite answer: " + AnswerText, 25, 0)})
 
             ' Tests the raw reply, not the filtered AnswerText, which only feeds the log.
             If Not text.Contains("OK") Then
                 'authentication failed.. invite not accepted
-                RaiseEvent LogChanged(Me, New LogChangedEventArgs("authentication failed!", 100, 2))
+                Raise(LogChangedEvent, {Me, New LogChangedEventArgs("authentication failed!", 100, 2)})
                 Return
             End If
 
-            RaiseEvent LogChanged(Me, New LogChangedEventArgs("authentication correct!", 30, 0))
+            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("authentication correct!", 30, 0)})
 
             _commandSocket.Close()
 
-            RaiseEvent LogChanged(Me, New LogChangedEventArgs("waiting for device...", 35, 0))
+            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("waiting for device...", 35, 0)})
 
             ' Accept has no timeout and waits until the device connects.
             Dim socket As Socket = _dataSocket.Accept()
 
-            RaiseEvent LogChanged(Me, New LogChangedEventArgs("Connected : " + socket.RemoteEndPoint.ToString(), 40, 0))
+            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("Connected : " + socket.RemoteEndPoint.ToString(), 40, 0)})
 
             socket.SendTimeout = 120000
             socket.ReceiveTimeout = 60000
 
 
-            RaiseEvent LogChanged(Me, New LogChangedEventArgs("Sending file...", 50, 0))
+            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("Sending file...", 50, 0)})
 
             ' SendFile reports no progress, so this thread steps 50 to 80 once per second, about
             ' 31 s.
@@ -177,18 +177,18 @@ Public Class OTAUpdateClient
 
             t.Abort()
 
-            RaiseEvent LogChanged(Me, New LogChangedEventArgs("Waiting for transfer completed...", 99, 0))
+            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("Waiting for transfer completed...", 99, 0)})
 
             ' Any reply, or the device closing the connection, is taken as success.
             socket.Receive(rbuff)
 
-            RaiseEvent LogChanged(Me, New LogChangedEventArgs("Success!!", 100, 1))
+            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("Success!!", 100, 1)})
 
             socket.Close()
 
             _dataSocket.Close()
         Catch ex As Exception
-            RaiseEvent LogChanged(Me, New LogChangedEventArgs("Error: " + ex.Message, 100, 2))
+            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("Error: " + ex.Message, 100, 2)})
             If t IsNot Nothing Then
                 t.Abort()
             End If
@@ -199,7 +199,7 @@ Public Class OTAUpdateClient
 
     Private Sub Virtualpercent()
         For i = 50 To 80
-            RaiseEvent LogChanged(Me, New LogChangedEventArgs("....", i, 0))
+            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("....", i, 0)})
 
             Thread.Sleep(1000)
         Next
