@@ -4,9 +4,9 @@ Public Module Invoke
             ' Make a copy and iterate each event to ensure that
             ' We handle asynchronous events safely
             For Each listener In [event].GetInvocationList()
-                ' Each target must be Nothing or implement ISynchronizeInvoke; CType throws on any
-                ' other object.
-                Dim sync = CType(listener.Target, ComponentModel.ISynchronizeInvoke)
+                ' A target that does not implement ISynchronizeInvoke gives Nothing and is invoked
+                ' directly.
+                Dim sync = TryCast(listener.Target, ComponentModel.ISynchronizeInvoke)
                 If sync Is Nothing OrElse Not sync.InvokeRequired Then
                     ' Perform a standard dynamic invoke
                     listener.DynamicInvoke(data)

@@ -84,6 +84,7 @@ Public Class OTAUpdateClient
 
     Public Sub UploadFirmware(ByVal localAddress As String, ByVal remoteAddress As String, ByVal remotePort As Integer, ByVal Filename As String, ByVal Command As OTACommand, Optional ByVal localPort As Integer = 0)
         Dim t As Thread = New Thread(New ThreadStart(AddressOf Virtualpercent))
+        Dim socket As Socket = Nothing
         Try
             _dataSocket = New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
             _commandSocket = New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
@@ -127,9 +128,9 @@ Public Class OTAUpdateClient
             _commandSocket.SendTo(Encoding.ASCII.GetBytes(inviteMessage), RemoteEndPoint)
 
             ' Blocks for up to 5000 ms; a timeout throws and is reported through the Catch block.
-            _commandSocket.Receive(rbuff)
+            Dim received As Integer = _commandSocket.Receive(rbuff)
 
-            Dim text As String = Encoding.ASCII.GetString(rbuff).Trim()
+            Dim text As String = Encoding.ASCII.GetString(rbuff, 0, received).Trim()
 
             Dim AnswerText As String = ""
 
@@ -159,7 +160,7 @@ Public Class OTAUpdateClient
             Raise(LogChangedEvent, {Me, New LogChangedEventArgs("waiting for device...", 35, 0)})
 
             ' Accept has no timeout and waits until the device connects.
-            Dim socket As Socket = _dataSocket.Accept()
+            socket = _dataSocket.Accept()
 
             Raise(LogChangedEvent, {Me, New LogChangedEventArgs("Connected : " + socket.RemoteEndPoint.ToString(), 40, 0)})
 
@@ -192,9 +193,12 @@ Public Class OTAUpdateClient
             If t IsNot Nothing Then
                 t.Abort()
             End If
+        Finally
+            ' Also reached by the early Return and on errors, so no socket stays open.
+            If socket IsNot Nothing Then socket.Dispose()
+            _dataSocket.Dispose()
+            _commandSocket.Dispose()
         End Try
-        _dataSocket.Dispose()
-        _commandSocket.Dispose()
     End Sub
 
     Private Sub Virtualpercent()
