@@ -91,7 +91,7 @@ Public Class OTAUpdateClient
 
             Dim Local_IpAdress As IPAddress = IPAddress.Parse(localAddress)
 
-            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("starting response socket...", 5, 0)})
+            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("starting response socket...", 5, Rank.Debug)})
 
             Dim LocalEndPoint As IPEndPoint = New IPEndPoint(Local_IpAdress, localPort)
 
@@ -104,23 +104,23 @@ Public Class OTAUpdateClient
             ' for the invite.
             Dim ep As IPEndPoint = TryCast(_dataSocket.LocalEndPoint, IPEndPoint)
 
-            Raise(LogChangedEvent, {Me, New LogChangedEventArgs(String.Format("bound to {0}", ep), 10, 0)})
+            Raise(LogChangedEvent, {Me, New LogChangedEventArgs(String.Format("bound to {0}", ep), 10, Rank.Debug)})
 
             Dim FileBytes() As Byte = My.Computer.FileSystem.ReadAllBytes(Filename)
             ' Invite format is "<command> <port> <size> <md5>\n", e.g. "0 50123 409600 " plus 32
             ' hex characters for a 409600-byte flash image.
             Dim inviteMessage As String = $"{CInt(Command)} {ep.Port} {FileBytes.Length} {MD5Hash(FileBytes)}" & vbLf
 
-            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("invite message: " + inviteMessage.Trim, 15, 0)})
+            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("invite message: " + inviteMessage.Trim, 15, Rank.Debug)})
 
 
             Dim remote_ipAdress = Dns.GetHostAddresses(remoteAddress).FirstOrDefault
 
             Dim RemoteEndPoint As IPEndPoint = New IPEndPoint(remote_ipAdress, remotePort)
 
-            Raise(LogChangedEvent, {Me, New LogChangedEventArgs(String.Format("remote ip: {0}", remote_ipAdress), 15, 0)})
+            Raise(LogChangedEvent, {Me, New LogChangedEventArgs(String.Format("remote ip: {0}", remote_ipAdress), 15, Rank.Debug)})
 
-            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("sending invitation...", 20, 0)})
+            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("sending invitation...", 20, Rank.Debug)})
 
             _commandSocket.ReceiveTimeout = 5000
             _commandSocket.SendTimeout = 5000
@@ -144,31 +144,31 @@ Public Class OTAUpdateClient
             Next
 
 
-            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("invite answer: " + AnswerText, 25, 0)})
+            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("invite answer: " + AnswerText, 25, Rank.Debug)})
 
             ' Tests the raw reply, not the filtered AnswerText, which only feeds the log.
             If Not text.Contains("OK") Then
                 'authentication failed.. invite not accepted
-                Raise(LogChangedEvent, {Me, New LogChangedEventArgs("authentication failed!", 100, 2)})
+                Raise(LogChangedEvent, {Me, New LogChangedEventArgs("authentication failed!", 100, Rank.Exception_Or_Fail)})
                 Return
             End If
 
-            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("authentication correct!", 30, 0)})
+            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("authentication correct!", 30, Rank.Debug)})
 
             _commandSocket.Close()
 
-            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("waiting for device...", 35, 0)})
+            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("waiting for device...", 35, Rank.Debug)})
 
             ' Accept has no timeout and waits until the device connects.
             socket = _dataSocket.Accept()
 
-            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("Connected : " + socket.RemoteEndPoint.ToString(), 40, 0)})
+            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("Connected : " + socket.RemoteEndPoint.ToString(), 40, Rank.Debug)})
 
             socket.SendTimeout = 120000
             socket.ReceiveTimeout = 60000
 
 
-            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("Sending file...", 50, 0)})
+            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("Sending file...", 50, Rank.Debug)})
 
             ' SendFile reports no progress, so this thread steps 50 to 80 once per second, about
             ' 31 s.
@@ -178,18 +178,18 @@ Public Class OTAUpdateClient
 
             t.Abort()
 
-            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("Waiting for transfer completed...", 99, 0)})
+            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("Waiting for transfer completed...", 99, Rank.Debug)})
 
             ' Any reply, or the device closing the connection, is taken as success.
             socket.Receive(rbuff)
 
-            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("Success!!", 100, 1)})
+            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("Success!!", 100, Rank.Sucess)})
 
             socket.Close()
 
             _dataSocket.Close()
         Catch ex As Exception
-            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("Error: " + ex.Message, 100, 2)})
+            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("Error: " + ex.Message, 100, Rank.Exception_Or_Fail)})
             If t IsNot Nothing Then
                 t.Abort()
             End If
@@ -203,7 +203,7 @@ Public Class OTAUpdateClient
 
     Private Sub Virtualpercent()
         For i = 50 To 80
-            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("....", i, 0)})
+            Raise(LogChangedEvent, {Me, New LogChangedEventArgs("....", i, Rank.Debug)})
 
             Thread.Sleep(1000)
         Next

@@ -24,7 +24,7 @@ Public Class InvokeTests
             Dim raisingThread As Integer
             Task.Run(Sub()
                          raisingThread = Thread.CurrentThread.ManagedThreadId
-                         Raise(listeners, {ota, New OTAUpdateClient.LogChangedEventArgs("from another thread", 40, 0)})
+                         Raise(listeners, {ota, New OTAUpdateClient.LogChangedEventArgs("from another thread", 40, OTAUpdateClient.Rank.Debug)})
                      End Sub).Wait()
             Assert.Equal(raisingThread, ordinaryListenerThread)
             Assert.Equal(raisingThread, sharedListenerThread)
