@@ -97,8 +97,7 @@ Public Class Form1
         Try
             Dim client As New WebClient
             Dim infos = client.DownloadString("http://" & OTAUpdateClient.BoardAddress & "/sys")
-            Dim thisobj = New JavaScriptSerializer().DeserializeObject(infos)
-            Dim dic As Dictionary(Of String, Object) = thisobj
+            Dim dic As Dictionary(Of String, Object) = New JavaScriptSerializer().DeserializeObject(infos)
             ' Any failure, including a missing "fw" key or a reply that is not a JSON object, ends
             ' in "".
             If Not dic Is Nothing Then
@@ -142,7 +141,7 @@ Public Class Form1
         binStream.CopyTo(file)
         binStream.Close()
         file.Close()
-        Ota.UploadFirmware(myip, OTAUpdateClient.BoardAddress, "8266", tmpPath, OTAUpdateClient.OTACommand.FLASH, 0)
+        Ota.UploadFirmware(myip, OTAUpdateClient.BoardAddress, 8266, tmpPath, OTAUpdateClient.OTACommand.FLASH, 0)
         My.Computer.FileSystem.DeleteFile(tmpPath)
         ' Keeps updstar set ten more seconds after the upload returns, so the timer does not
         ' re-enable the buttons meanwhile.
@@ -159,7 +158,7 @@ Public Class Form1
         binStream.CopyTo(file)
         binStream.Close()
         file.Close()
-        Ota.UploadFirmware(myip, OTAUpdateClient.BoardAddress, "8266", tmpPath, OTAUpdateClient.OTACommand.SPIFFS, 0)
+        Ota.UploadFirmware(myip, OTAUpdateClient.BoardAddress, 8266, tmpPath, OTAUpdateClient.OTACommand.SPIFFS, 0)
         My.Computer.FileSystem.DeleteFile(tmpPath)
         Thread.Sleep(10000)
 
